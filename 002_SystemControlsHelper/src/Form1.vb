@@ -11,7 +11,7 @@ Public Class Form1
     Public Delegate Sub delProcessCommand(ByVal command As String)
     Public myProcessCommand As New delProcessCommand(AddressOf ProcessCommand)
 
-    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Form1_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
 
         ' Element 0 is the executable path. It matches no switch and is skipped. Switches run in
         ' the order given, and a repeated switch runs again.
