@@ -56,20 +56,28 @@ intptr_t CreateFileA(const char *name, int access, int share, void *security, in
     return fd;
 }
 
+/* The volume of a handle that CreateFileA gave: the name of the file that it opened. */
+static const char *volume(intptr_t handle, char *path, size_t size)
+{
+    char link[64];
+    snprintf(link, sizeof link, "/proc/self/fd/%d", (int)handle);
+    memset(path, 0, size);
+    readlink(link, path, size - 1);
+    return strrchr(path, '/') ? strrchr(path, '/') + 1 : path;
+}
+
 int DeviceIoControl(intptr_t device, int code, void *in, int in_size, void *out, int out_size, int *returned, void *overlapped)
 {
-    char link[64], path[PATH_MAX] = "";
-    snprintf(link, sizeof link, "/proc/self/fd/%d", (int)device);
-    readlink(link, path, sizeof path - 1);
-    const char *volume = strrchr(path, '/') ? strrchr(path, '/') + 1 : path;
-    say("kernel32 DeviceIoControl %s volume %s:", code == 0x2D4808 ? "IOCTL_STORAGE_EJECT_MEDIA" : "other", volume);
+    char path[PATH_MAX];
+    say("kernel32 DeviceIoControl %s volume %s:", code == 0x2D4808 ? "IOCTL_STORAGE_EJECT_MEDIA" : "other", volume(device, path, sizeof path));
     *returned = 0;
     return 1;
 }
 
 int CloseHandle(intptr_t handle)
 {
-    say("kernel32 CloseHandle");
+    char path[PATH_MAX];
+    say("kernel32 CloseHandle volume %s:", volume(handle, path, sizeof path));
     return close(handle) == 0;
 }
 

@@ -22,8 +22,6 @@ namespace MultiTrashHelper
 
         private void btnYes_Click(object sender, EventArgs e)
         {
-            btnYes.Enabled = false;
-            btnNo.Enabled = false;
             foreach (string file in Program.FileList)
             {
                 if (Program.IsShredder)

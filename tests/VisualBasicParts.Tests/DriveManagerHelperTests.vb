@@ -30,7 +30,7 @@ Public Class DriveManagerHelperTests
 
         Assert.Equal({"kernel32 CreateFileA \\.\E: share 0: opened",
                       "kernel32 DeviceIoControl IOCTL_STORAGE_EJECT_MEDIA volume E:",
-                      "kernel32 CloseHandle",
+                      "kernel32 CloseHandle volume E:",
                       "kernel32 CreateFileA \\.\E: share 0: in use"}, Lines(4))
     End Sub
 
@@ -42,7 +42,7 @@ Public Class DriveManagerHelperTests
 
         Assert.Equal({"kernel32 CreateFileA \\.\E: share 7: opened",
                       "kernel32 DeviceIoControl IOCTL_STORAGE_EJECT_MEDIA volume E:",
-                      "kernel32 CloseHandle"}, Lines(3))
+                      "kernel32 CloseHandle volume E:"}, Lines(3))
     End Sub
 
     <Fact>
