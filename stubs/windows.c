@@ -9,19 +9,28 @@
 #include <unistd.h>
 #include "log.h"
 
-/* SHELLEXECUTEINFO laid out as 001's Form1 marshals it: strings narrow, handles pointer-sized. */
+/* SHELLEXECUTEINFO as Windows lays it out (narrow strings): handles and pointers are pointer-sized.
+   Like Windows, ShellExecuteEx refuses a cbSize other than the size of this structure. */
 struct shell_execute_info
 {
     int cbSize, fMask;
     void *hwnd;
     const char *lpVerb, *lpFile, *lpParameters, *lpDirectory;
-    int nShow, hInstApp, lpIDList;
+    int nShow;
+    void *hInstApp, *lpIDList;
     const char *lpClass;
-    int hkeyClass, dwHotKey, hIcon, hProcess;
+    void *hkeyClass;
+    int dwHotKey;
+    void *hIcon, *hProcess;
 };
 
 int ShellExecuteEx(struct shell_execute_info *info)
 {
+    if (info->cbSize != (int)sizeof *info)
+    {
+        say("shell32 ShellExecuteEx refuses cbSize %d", info->cbSize);
+        return 0;
+    }
     say("shell32 ShellExecuteEx verb %s file %s mask %d show %d", info->lpVerb, info->lpFile, info->fMask, info->nShow);
     return 1;
 }

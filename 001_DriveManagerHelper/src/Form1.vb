@@ -20,13 +20,13 @@ Public Class Form1
         Public lpParameters As String
         Public lpDirectory As String
         Public nShow As Integer
-        Public hInstApp As Integer
-        Public lpIDList As Integer
+        Public hInstApp As System.IntPtr
+        Public lpIDList As System.IntPtr
         Public lpClass As String
-        Public hkeyClass As Integer
+        Public hkeyClass As System.IntPtr
         Public dwHotKey As Integer
-        Public hIcon As Integer
-        Public hProcess As Integer
+        Public hIcon As System.IntPtr
+        Public hProcess As System.IntPtr
     End Class
 #End Region
 #Region "Delegates"
