@@ -1,6 +1,7 @@
 /* Stand-in for the Windows DLLs that 001 and 002 call: shell32, mpr, kernel32, user32 and
    wtsapi32. stubs/run builds it as libwindows.so and links each DLL's name to it. Every call
-   writes one line of what it was asked (log.h) and returns the success value of the call. */
+   writes one line of what it was asked (log.h) and returns the success value of the call, except
+   where noted below. */
 #include <fcntl.h>
 #include <limits.h>
 #include <stdint.h>
