@@ -1,5 +1,4 @@
 using System;
-using Native = System.IntPtr;
 using System.Windows.Forms;
 using System.Runtime.InteropServices;
 using System.Reflection;
@@ -81,8 +80,8 @@ namespace Sidebar7
         /// without this field the GC could collect it and a later callback would crash.
         /// </summary>
         LocalizedProc LocalizedCallback;
-        delegate void LocalizedProc(string Name, Native Local);
-        internal void Localized(string Name, Native Local)
+        delegate void LocalizedProc(string Name, IntPtr Local);
+        internal void Localized(string Name, IntPtr Local)
         {
             string s;
             try
