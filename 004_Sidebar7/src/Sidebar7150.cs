@@ -18,14 +18,14 @@ namespace Sidebar7
         bool Is64;
 
         [DllImport(NativeDLL32, SetLastError = false, CharSet = CharSet.Unicode, ThrowOnUnmappableChar = false)]
-        static extern bool CreateNative32(LocalizedProc Proc2, string GadgetPath, int SidebarWidth, int TopSpace);
+        static extern bool CreateNative32(LocalizedProc Callback, string GadgetPath, int SidebarWidth, int TopSpace);
         [DllImport(NativeDLL32, SetLastError = false, ThrowOnUnmappableChar = false)]
         static extern void ReleaseNative32();
         [DllImport(NativeDLL32, SetLastError = false, ThrowOnUnmappableChar = false)]
         static extern void CheckVersionNative32(int Version);
 
         [DllImport(NativeDLL64, SetLastError = false, CharSet = CharSet.Unicode, ThrowOnUnmappableChar = false)]
-        static extern bool CreateNative64(LocalizedProc Proc2, string GadgetPath, int SidebarWidth, int TopSpace);
+        static extern bool CreateNative64(LocalizedProc Callback, string GadgetPath, int SidebarWidth, int TopSpace);
         [DllImport(NativeDLL64, SetLastError = false, ThrowOnUnmappableChar = false)]
         static extern void ReleaseNative64();
         [DllImport(NativeDLL64, SetLastError = false, ThrowOnUnmappableChar = false)]
@@ -52,7 +52,7 @@ namespace Sidebar7
         public void CheckVersion(int Version)
         {
             if (Sidebar7150.Version != Version)
-                MessageBox.Show("Version " + Version + " (" + "Javascript" + ") ungleich " + Sidebar7150.Version + " (" + ".NET" + ")", "7 Sidebar");
+                MessageBox.Show("Version " + Version + " (Javascript) ungleich " + Sidebar7150.Version + " (.NET)", "7 Sidebar");
             // Bitness is found by trial: if loading or calling the 32-bit DLL throws, Is64 is set
             // and the 64-bit DLL is tried. CheckVersion must therefore run before Init and
             // Dispose.
@@ -67,9 +67,9 @@ namespace Sidebar7
                 {
                     CheckVersionNative64(Sidebar7150.Version);
                 }
-                catch (Exception ex1)
+                catch (Exception ex)
                 {
-                    MessageBox.Show("Only x86 and x64 are supported" + "\n" + "Exception" + ": " + ex1.Message, "7 Sidebar");
+                    MessageBox.Show("Only x86 and x64 are supported\nException: " + ex.Message, "7 Sidebar");
                 }
             }
         }
@@ -83,22 +83,22 @@ namespace Sidebar7
         delegate void LocalizedProc(string Name, IntPtr Local);
         internal void Localized(string Name, IntPtr Local)
         {
-            string s;
+            string translation;
             try
             {
                 Type type = jsLocalized.GetType();
                 // An empty member name with InvokeMethod calls the script object itself as a
                 // function, passing Name.
-                s = (string)type.InvokeMember("", BindingFlags.InvokeMethod, null, jsLocalized, new object[] { Name });
+                translation = (string)type.InvokeMember("", BindingFlags.InvokeMethod, null, jsLocalized, new object[] { Name });
             }
             catch (Exception ex)
             {
                 // On failure the error text is sent back as the translation, so no exception
                 // crosses into native code.
-                s = Name + ": " + ex.Message;
+                translation = Name + ": " + ex.Message;
             }
-            if (s != null)
-                Marshal.Copy(s.ToCharArray(), 0, Local, Math.Min(s.Length, 1024 - 1));
+            if (translation != null)
+                Marshal.Copy(translation.ToCharArray(), 0, Local, Math.Min(translation.Length, 1024 - 1));
         }
     }
 }
