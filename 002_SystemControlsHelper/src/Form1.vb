@@ -79,15 +79,10 @@ Public Class Form1
         psi.UseShellExecute = False
         psi.WindowStyle = ProcessWindowStyle.Minimized
 
-        psi.CreateNoWindow = True
-
-
-
-        Dim proc As New System.Diagnostics.Process()
         psi.FileName = "shutdown"
         psi.Arguments = "-l"
 
-        proc = System.Diagnostics.Process.Start(psi)
+        System.Diagnostics.Process.Start(psi)
 
 
     End Sub
@@ -100,14 +95,11 @@ Public Class Form1
         psi.UseShellExecute = False
         psi.WindowStyle = ProcessWindowStyle.Minimized
 
-        psi.CreateNoWindow = True
-
-        Dim proc As New System.Diagnostics.Process()
         psi.FileName = "shutdown"
         ' -p turns off at once, with no timeout.
         psi.Arguments = "-p"
 
-        proc = System.Diagnostics.Process.Start(psi)
+        System.Diagnostics.Process.Start(psi)
     End Sub
 
     Public Sub Restart()
@@ -119,14 +111,11 @@ Public Class Form1
         psi.UseShellExecute = False
         psi.WindowStyle = ProcessWindowStyle.Minimized
 
-        psi.CreateNoWindow = True
-
-        Dim proc As New System.Diagnostics.Process()
         psi.FileName = "shutdown"
         ' -r restarts, -f closes running programs without asking, and -t 01 waits one second.
         psi.Arguments = "-r -f -t 01"
 
-        proc = System.Diagnostics.Process.Start(psi)
+        System.Diagnostics.Process.Start(psi)
 
     End Sub
 
