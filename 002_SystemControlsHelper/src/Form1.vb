@@ -62,12 +62,11 @@ Public Class Form1
     End Sub
 
     Public Sub Run()
-        ' Virtual keys 91 and 82 are the left Windows key and R. Pressing both before releasing
-        ' either opens Run.
-        keybd_event(91, 0, 0, 0) 'Keydown
-        keybd_event(82, 0, 0, 0)
-        keybd_event(91, 0, &H2, 0) 'Keyup
-        keybd_event(82, 0, &H2, 0)
+        ' Pressing the left Windows key and R before releasing either opens Run.
+        keybd_event(Keys.LWin, 0, 0, 0) 'Keydown
+        keybd_event(Keys.R, 0, 0, 0)
+        keybd_event(Keys.LWin, 0, &H2, 0) 'Keyup
+        keybd_event(Keys.R, 0, &H2, 0)
     End Sub
 
 
