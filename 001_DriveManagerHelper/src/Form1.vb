@@ -133,7 +133,7 @@ Public Class Form1
         SHFormatDrive(IntPtr.Zero, Asc(drive) - 65, &HFFFF, 0)
     End Sub
     Public Function SafeEjectDrive(ByVal drive As String) As Boolean
-        Dim x As Integer
+        Dim bytesReturned As Integer
         Dim strSymbolicName As String
         Dim RemHandle As IntPtr
         ' A path such as "\\.\C:" opens the volume device itself rather than a file on it.
@@ -146,12 +146,12 @@ Public Class Form1
         End If
         ' The result of the control call is not checked, so True only means the volume could be
         ' opened.
-        DeviceIoControl(RemHandle, IOCTL_STORAGE_EJECT_MEDIA, IntPtr.Zero, 0, IntPtr.Zero, 0, x, IntPtr.Zero)
+        DeviceIoControl(RemHandle, IOCTL_STORAGE_EJECT_MEDIA, IntPtr.Zero, 0, IntPtr.Zero, 0, bytesReturned, IntPtr.Zero)
         CloseHandle(RemHandle)
         Return True
     End Function
     Public Function EjectDrive(ByVal drive As String) As Boolean
-        Dim x As Integer
+        Dim bytesReturned As Integer
         Dim strSymbolicName As String
         Dim RemHandle As IntPtr
         strSymbolicName = "\\.\" & drive & ":"
@@ -161,7 +161,7 @@ Public Class Form1
         If RemHandle = INVALID_HANDLE_VALUE Then
             Return False
         End If
-        DeviceIoControl(RemHandle, IOCTL_STORAGE_EJECT_MEDIA, IntPtr.Zero, 0, IntPtr.Zero, 0, x, IntPtr.Zero)
+        DeviceIoControl(RemHandle, IOCTL_STORAGE_EJECT_MEDIA, IntPtr.Zero, 0, IntPtr.Zero, 0, bytesReturned, IntPtr.Zero)
         CloseHandle(RemHandle)
         Return True
     End Function
